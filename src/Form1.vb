@@ -34,10 +34,12 @@ Public Class Form1
         }
 
     Public Sub New()
+        InitializeComponent()
         Me.Text = "Image Thumbnail Viewer 0.01"
-        Me.Size = New Size(1000, 660)
         Me.StartPosition = FormStartPosition.CenterScreen
         Me.Font = New System.Drawing.Font("Consolas", 10)
+        ' Set after the font: Mono scales the form for the new font under AutoScaleMode.Font.
+        Me.Size = New Size(1000, 660)
         ' KeyPreview sends keys to the form before the focused control, so the shortcuts work
         ' while the list has focus. Add and Subtract are the numeric keypad keys, and D0 is the
         ' top-row 0.

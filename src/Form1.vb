@@ -162,6 +162,7 @@ Public Class Form1
         pnlPreview.Controls.Add(picPreview)
 
         AddHandler picPreview.MouseWheel, AddressOf PicPreview_MouseWheel
+        AddHandler picPreview.DoubleClick, AddressOf PicPreview_DoubleClick
 
         AddHandler lvThumbnails.DoubleClick, AddressOf LvThumbnails_DoubleClick
 
@@ -169,8 +170,8 @@ Public Class Form1
             AddressOf lvThumbnails_MouseDown
 
         lblInfo = New Label()
-        lblInfo.Location = New Point(430, 570)
-        lblInfo.Size = New Size(540, 40)
+        lblInfo.Location = New Point(10, 602)
+        lblInfo.Size = New Size(960, 19)
 
         cboThumbSize = New ComboBox()
         With cboThumbSize

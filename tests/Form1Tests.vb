@@ -102,4 +102,25 @@ Public Class Form1Tests
         Assert.Equal({"Copy Image", "", "Open Recycle Bin", "Open Folder", "Rename", "", "Delete"},
                      List.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Select(Function(i) i.Text))
     End Sub
+
+    <Fact>
+    Public Sub InfoLineIsSeenBelowThePreview()
+        Dim panel = Viewer.Controls.OfType(Of Panel)().Single()
+        Assert.False(Info.Bounds.IntersectsWith(panel.Bounds))
+        Assert.True(Viewer.ClientRectangle.Contains(Info.Bounds))
+    End Sub
+
+    <Fact>
+    Public Sub DoubleClickOnThePreviewOpensFullScreen()
+        Browse()
+        Item("wide.jpg").Selected = True
+        Dim shown As Size
+        Assert.True(Answering(Sub(fs)
+                                  Dim pic = fs.Controls.OfType(Of PictureBox)().Single()
+                                  shown = pic.Image.Size
+                                  Raise(pic, "OnDoubleClick", EventArgs.Empty)
+                              End Sub, Sub() Raise(Preview, "OnDoubleClick", EventArgs.Empty)))
+        Assert.Equal(New Size(300, 150), shown)
+        Assert.False(Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal))
+    End Sub
 End Class

@@ -89,6 +89,28 @@ Public Class Form1Tests
         Return List.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(n) n).ToArray()
     End Function
 
+    ' Runs act with PATH set to a folder whose explorer.exe records its arguments, and returns them.
+    Private Function ExplorerArguments(act As Action) As String
+        Dim bin = Path.Combine(Folder, "bin")
+        Dim record = Path.Combine(bin, "arguments")
+        Directory.CreateDirectory(bin)
+        File.WriteAllText(Path.Combine(bin, "explorer.exe"), "#!/bin/sh" & vbLf & "printf '%s|' ""$@"" > """ & record & """" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(bin, "explorer.exe") & """").WaitForExit()
+        Dim oldPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", bin)
+        Try
+            act()
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
+        Dim until = Date.Now.AddSeconds(5)
+        While Not File.Exists(record) AndAlso Date.Now < until
+            Threading.Thread.Sleep(50)
+        End While
+        Threading.Thread.Sleep(100)
+        Return If(File.Exists(record), File.ReadAllText(record), Nothing)
+    End Function
+
     <Fact>
     Public Sub StartShowsTheMainWindow()
         Assert.Equal("Image Thumbnail Viewer 0.01", Viewer.Text)
@@ -122,5 +144,33 @@ Public Class Form1Tests
                               End Sub, Sub() Raise(Preview, "OnDoubleClick", EventArgs.Empty)))
         Assert.Equal(New Size(300, 150), shown)
         Assert.False(Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal))
+    End Sub
+
+    <Fact>
+    Public Sub OpenFolderSelectsTheFileInExplorer()
+        Browse()
+        Item("wide.jpg").Selected = True
+        Assert.Equal("/select," & Path.Combine(Folder, "wide.jpg") & "|",
+                     ExplorerArguments(AddressOf MenuItem("Open Folder").PerformClick))
+    End Sub
+
+    <Fact>
+    Public Sub OpenRecycleBinStartsExplorerOrShowsTheError()
+        Browse()
+        Item("wide.jpg").Selected = True
+        Dim recycle = MenuItem("Open Recycle Bin")
+        Assert.Equal("shell:RecycleBinFolder|", ExplorerArguments(AddressOf recycle.PerformClick))
+        Dim caption As String = Nothing
+        Dim oldPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Folder)
+        Try
+            Assert.True(Answering(Sub(d)
+                                      caption = d.Text
+                                      Click(d, "OK")
+                                  End Sub, AddressOf recycle.PerformClick))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
+        Assert.Equal("Recycle Bin Error", caption)
     End Sub
 End Class

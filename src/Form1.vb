@@ -667,6 +667,10 @@ Public Class Form1
 
             If picPreview.Image IsNot Nothing Then
                 picPreview.Image.Dispose()
+                ' OriginalImage is the same object. Both are cleared, so a file that fails to load
+                ' below leaves no disposed image to paint or zoom.
+                picPreview.Image = Nothing
+                OriginalImage = Nothing
             End If
 
             ' Same clone-then-dispose pattern: the preview holds a copy, so Rename and Delete are

@@ -185,6 +185,11 @@ Public Class Form1Tests
         Assert.Equal(New Size(CInt(300 * zoom), CInt(150 * zoom)), Preview.Size)
         Assert.Equal(CInt(zoom * 100) & "%", ZoomLabel.Text)
         Assert.Equal($"Name: wide.jpg    Size: {New FileInfo(Wide).Length:N0} bytes    Dimensions: 300 x 150", Info.Text)
+        ' A file removed after the list was built shows its error and leaves no disposed image to zoom.
+        File.Delete(Path.Combine(Folder, "tall.PNG"))
+        Assert.Equal(1, Answering(Sub() Item("tall.PNG").Selected = True, Sub(d) Click(d, "OK")))
+        Button("+").PerformClick()
+        Assert.Null(Preview.Image)
     End Sub
 
     <Fact>

@@ -607,12 +607,21 @@ Public Class Form1
         ' images at another size remain.
         imgList.ImageSize = New Size(thumbSize, thumbSize)
 
-        Dim files As String() =
+        Dim files As String()
+        Try
+            files =
             Directory.GetFiles(CurrentFolder) _
           .Where(Function(f)
                      Return SupportedExtensions.Contains(
                          Path.GetExtension(f).ToLower())
                  End Function).ToArray()
+        Catch ex As Exception
+            ' A folder that cannot be listed or is gone leaves the list empty, and EndUpdate lets it
+            ' redraw.
+            lvThumbnails.EndUpdate()
+            MessageBox.Show(ex.Message)
+            Exit Sub
+        End Try
 
         lblInfo.Text = $"{files.Length} image(s) found"
 

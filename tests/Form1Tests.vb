@@ -162,6 +162,14 @@ Public Class Form1Tests
         Next
         Assert.Equal(4, Thumbs.LargeImageList.Images.Count)
         Assert.Equal("5 image(s) found", Info.Text)
+        ' A folder removed before a reload shows its error instead of throwing out of the reload.
+        Directory.Move(Folder, Folder & " moved")
+        Try
+            Assert.Equal(1, Answering(Sub() SizeBox.SelectedItem = "Small", Sub(d) Click(d, "OK")))
+        Finally
+            Directory.Move(Folder & " moved", Folder)
+        End Try
+        Assert.Empty(Thumbs.Items)
     End Sub
 
     <Fact>

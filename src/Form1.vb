@@ -288,7 +288,8 @@ Public Class Form1
         If lvThumbnails.SelectedItems.Count > 0 Then
             slideIndex = lvThumbnails.SelectedItems(0).Index
         Else
-            slideIndex = 0
+            ' The first tick steps from -1 to the first item.
+            slideIndex = -1
         End If
 
         slideTimer.Start()
@@ -390,6 +391,8 @@ Public Class Form1
             End If
         End Sub
             fs.ShowDialog()
+            ' Closing a modal form only hides it, so its window and controls are released here.
+            fs.Dispose()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Full Screen Viewer",

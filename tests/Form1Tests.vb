@@ -314,7 +314,7 @@ Public Class Form1Tests
     Public Sub CopyImagePutsTheFileOnTheClipboard()
         Browse()
         Item("wide.jpg").Selected = True
-        ' Mono's X11 clipboard carries the file drop list but drops the bitmap, so only the list is read back.
+        ' Read back under Mono, the clipboard gives the file drop list but not the bitmap, so only the list is checked.
         Assert.Equal(0, Answering(AddressOf MenuItem("Copy Image").PerformClick, Sub(d) d.Close()))
         Assert.Equal({Wide}, Clipboard.GetFileDropList().Cast(Of String)())
     End Sub
